@@ -47,7 +47,7 @@ Public Class DesktopCoordSysConverter
                         End If
                     End If
                 Catch ex As Exception
-
+                    myTrimbleConverter = Nothing
                 End Try
 
             End If

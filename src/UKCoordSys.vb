@@ -43,7 +43,7 @@ Namespace pelrito
             dZ = myENZ.Z - dShift(2)
         End Sub
 
-        ' Bilinear between the four nodes around (e, n)
+        ' Bilinear between the nodes around (e, n)
         Private Function GetShift(ByVal dE As Double, ByVal dN As Double) As Double()
             Dim dShift(2) As Double
             If dOSTN02 Is Nothing Then Return dShift

@@ -1,4 +1,4 @@
-' Stands in for Trimble's PFTCoordinateTransformer library: the settings are an EPSG code.
+' Stands in for Trimble's PFTCoordinateTransformer: the settings are an EPSG code.
 Imports Proj4Net.Core
 
 Public Class CoordinateTransformer
